@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="JWebService.asmx.vb" Class="easmobileWS.easmobileWS" %>
