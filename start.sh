@@ -16,7 +16,7 @@ nohup dotnet stubs/bin/Debug/net10.0/SqlServerStandIn.dll > /tmp/easmobileWS-sta
 nohup fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 > /tmp/easmobileWS-fastcgi.log 2>&1 &
 nginx -p "$PWD/" -c host/nginx.conf
 for i in $(seq 60); do
-  curl -s -o /dev/null -d "companycode=&hardware=" http://127.0.0.1:8080/JWebService.asmx/JVerification && exit 0
+  curl -sf -o /dev/null -d "companycode=&hardware=" http://127.0.0.1:8080/JWebService.asmx/JVerification && exit 0
   sleep 1
 done
 echo "the service did not answer on 127.0.0.1:8080" >&2
