@@ -6,11 +6,11 @@ Public Class LoginAndMasterDataTests
     End Function
 
     Public Shared Function Customer(customerid As String, birthdate As String) As String
-        Return "[{""mcustomerid"":""" & customerid & """,""mbranchid"":""1"",""mcompanyname"":""New Store"",""mcreditlimit"":""1500"",""mblocked"":""0""," &
-            """mpricereferenceid"":""1"",""mpaymentmodeid"":""1"",""mtinno"":""TIN-9"",""moscapwdno"":""SC-9"",""mlastname"":""Lim"",""mfirstname"":""Lea""," &
-            """mmiddlename"":"""",""mgender"":""F"",""mbirthdate"":""" & birthdate & """,""maddress"":""Town"",""mareaid"":""1"",""memail"":""lea@test""," &
-            """mfax"":"""",""mtelephone2"":""0917"",""mtelephone1"":""555-0400"",""mzipcode"":""1000"",""mcity"":""City"",""misactive"":""1""," &
-            """mupdatedbyid"":""100"",""mdateupdated"":""2026-12-01 08:00:00"",""msyncstatus"":""1"",""mbusinesstypeid"":""1""}]"
+        Return Record("mcustomerid", customerid, "mbranchid", "1", "mcompanyname", "New Store", "mcreditlimit", "1500", "mblocked", "0",
+            "mpricereferenceid", "1", "mpaymentmodeid", "1", "mtinno", "TIN-9", "moscapwdno", "SC-9", "mlastname", "Lim", "mfirstname", "Lea",
+            "mmiddlename", "", "mgender", "F", "mbirthdate", birthdate, "maddress", "Town", "mareaid", "1", "memail", "lea@test", "mfax", "",
+            "mtelephone2", "0917", "mtelephone1", "555-0400", "mzipcode", "1000", "mcity", "City", "misactive", "1", "mupdatedbyid", "100",
+            "mdateupdated", "2026-12-01 08:00:00", "msyncstatus", "1", "mbusinesstypeid", "1")
     End Function
 
     <Fact>

@@ -15,6 +15,15 @@ Public Module Service
         Return XDocument.Parse(body).Root.Value
     End Function
 
+    ' The JSON array alist of one record, from name, value pairs.
+    Public Function Record(ParamArray fields As String()) As String
+        Dim pairs As New List(Of String)
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            pairs.Add(JsonSerializer.Serialize(fields(i)) & ":" & JsonSerializer.Serialize(fields(i + 1)))
+        Next
+        Return "[{" & String.Join(",", pairs) & "}]"
+    End Function
+
     Public Function PostJson(method As String, ParamArray fields As String()) As JsonElement
         Return JsonDocument.Parse(Post(method, fields)).RootElement
     End Function
