@@ -66,3 +66,5 @@ INSERT INTO cashfund_pc VALUES (1, 10, 1000), (1, 20, 500);
 INSERT INTO expenses_pc VALUES (1, 1, 10, 'Fuel');
 INSERT INTO vendor_pc VALUES (1, 1, 10, 'Gas Station');
 CALL ece.spInventoryDump(10); CALL ece.spInventoryDump(20);
+INSERT INTO cashdisbursement (cddate, vendorid, expenseid, amount, panelid, comment, status, createdbyid, datecreated)
+  VALUES ('2026-01-03', 1, 1, 40, 1, 'Toll', 1, 100, '2026-01-03');
