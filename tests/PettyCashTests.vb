@@ -1,0 +1,51 @@
+' Petty cash: PC1 is a panel account of branch 1, warehouse 10 (fund 1000); PC2 the branch's main
+' account (funds 1000 + 500). Both passwords are pc123.
+Public Class PettyCashTests
+    Private Shared Function Transact(loginuserpass As String, jsonstring As String) As String
+        Return Post("transact", "companycode", "TESTCO", "hardware", "DEV1", "jsonstring", jsonstring, "loginuserpass", loginuserpass,
+                    "branchid", "", "warehouseid", "")
+    End Function
+
+    Private Shared Function Expense(employeeid As String, warehouseid As String, amount As String, comment As String) As String
+        Return "{""cdid"":""0"",""branchid"":""1"",""warehouseid"":""" & warehouseid & """,""employeeid"":""" & employeeid &
+            """,""cddate"":""2026-12-13"",""vendorid"":""1"",""expenseid"":""1"",""amount"":""" & amount & """,""comment"":""" & comment & """}"
+    End Function
+
+    <Fact>
+    Public Sub TransactInsertsTheRecordsUnderFreshCdidsAndAnswersThePanelsCashOnHand()
+        Dim answer As JsonElement = JsonDocument.Parse(Transact("PC1 pc123", "[" & Expense("PC1", "10", "20", "Tip") & "," & Expense("PC1", "10", "30", "Fare") & "]")).RootElement
+        Assert.Equal("1", answer.GetProperty("useremployee_pc")(0).GetProperty("branchid").GetString())
+        Dim records As List(Of JsonElement) = answer.GetProperty("cashdisbursement_pc").EnumerateArray().ToList()
+        Dim tip As Integer = CInt(records.Single(Function(r) r.GetProperty("comment").GetString() = "Tip").GetProperty("cdid").GetString())
+        Dim fare As Integer = CInt(records.Single(Function(r) r.GetProperty("comment").GetString() = "Fare").GetProperty("cdid").GetString())
+        Assert.Equal(tip + 1, fare)
+        Assert.Equal(2, records.Count)
+        Assert.Equal("950.0000", answer.GetProperty("cashonhand_pc")(0).GetProperty("maxallowedamount").GetString())
+    End Sub
+
+    <Fact>
+    Public Sub TransactOfAMainAccountAnswersTheBranchsCashOnHand()
+        Dim answer As JsonElement = JsonDocument.Parse(Transact("PC2 pc123", "[" & Expense("PC2", "20", "15", "Ink") & "]")).RootElement
+        Dim spent As Decimal = CDec(Scalar("SELECT SUM(amount) FROM ece.cashdisbursement_pc WHERE branchid = 1"))
+        Assert.Equal(1500D - spent, CDec(answer.GetProperty("cashonhand_pc")(0).GetProperty("maxallowedamount").GetString()))
+    End Sub
+
+    <Fact>
+    Public Sub TransactWithAWrongPasswordFindsNoRecord()
+        Assert.Equal("No record found!", Transact("PC1 wrong", "[" & Expense("PC1", "10", "5", "Never") & "]"))
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ece.cashdisbursement_pc WHERE comment = 'Never'"))
+    End Sub
+
+    <Fact>
+    Public Sub UpdatebpauapUpdatesTheTerminalsAccount()
+        Assert.Equal("YES", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "DEV1", "tid", "1", "bpa", "BPA1", "uaid", "UA1",
+                                     "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+        Assert.Equal("BPA1" & vbTab & "UA1" & vbTab & "8OE7QF6Ncn+IXX9CvuZMGw==", Scalar("SELECT bpa, uaid, uap FROM ece.terminal WHERE terminalid = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub UpdatebpauapOfAnUnknownTerminalAnswersNo()
+        Assert.Equal("NO", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "DEV1", "tid", "999", "bpa", "BPA1", "uaid", "UA1",
+                                    "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+    End Sub
+End Class
