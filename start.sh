@@ -9,9 +9,12 @@ service mariadb start >/dev/null
 for f in db/*.sql; do mysql < "$f"; done
 dotnet build -nologo -v q stubs/SqlServerStandIn.vbproj
 dotnet build -nologo -v q src/easmobileWS.vbproj
-pkill -f SqlServerStandIn.dll || true
-pkill -f fastcgi-mono-server4 || true
-[ -f /tmp/easmobileWS-nginx.pid ] && nginx -p "$PWD" -c host/nginx.conf -s stop 2>/dev/null || true
+[ -f /tmp/easmobileWS-nginx.pid ] && nginx -p "$PWD/" -c host/nginx.conf -s stop 2>/dev/null || true
+pkill -f 'SqlServerStandIn.dll|fastcgi-mono-server4' || true
+for i in $(seq 50); do
+  pgrep -f 'SqlServerStandIn.dll|fastcgi-mono-server4' >/dev/null || [ -f /tmp/easmobileWS-nginx.pid ] || break
+  sleep 0.2
+done
 nohup dotnet stubs/bin/Debug/net10.0/SqlServerStandIn.dll > /tmp/easmobileWS-standin.log 2>&1 &
 nohup fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 > /tmp/easmobileWS-fastcgi.log 2>&1 &
 nginx -p "$PWD/" -c host/nginx.conf
