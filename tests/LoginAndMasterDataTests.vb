@@ -74,6 +74,7 @@ Public Class LoginAndMasterDataTests
         Dim changed As JsonElement = PostJson("JDownloadCustomers", "companycode", "TESTCO", "hardware", "DEV1", "dateupdated", "2026-06-01", "empid", "100", "dbname", "ece").GetProperty("DLCust")
         Assert.Equal("New Store", changed.EnumerateArray().Single().GetProperty("companyname").GetString())
         Assert.Equal("0917", changed(0).GetProperty("mobileno").GetString())
+        Assert.Equal("1", changed(0).GetProperty("isactive").GetString())
     End Sub
 
     <Fact>
