@@ -47,6 +47,8 @@ INSERT INTO payment (paymentbranchid, paymentid, branchid, terminalid, datepaid,
   VALUES ('PAY-OFFICE-1', 1, 1, 1, '2026-01-06', 100, 500, 0, 300, 0, '2026-01-06');
 INSERT INTO paymentcheck (paymentcheckid, paymentbranchid, checkno, amount, checkdate, bankno, accountno, memo, status)
   VALUES (900, 'PAY-OFFICE-1', 'CHK-900', 300, '2026-02-01', 1, 'ACC-1', 'post-dated', 'OnHold');
+INSERT INTO paymentdetail (paymentbranchid, invoicebranchid, paidamount, invoiceamount, invoicebalance)
+  VALUES ('PAY-OFFICE-1', 'INV-OFFICE-1', 125, 125, 0);
 INSERT INTO panel VALUES (1, 1, 10, 'Van 10 cash'), (2, 1, 20, 'Van 20 cash');
 INSERT INTO cashflow (transno, panelid, cashindate, amount, transtype, status, createdbyid, datecreated) VALUES
   ('CF-1', 1, '2026-01-02', 2000, 'IN', 1, 1, '2026-01-02'), ('CF-2', 2, '2026-01-02', 900, 'IN', 1, 1, '2026-01-02');
