@@ -2,6 +2,7 @@
 -- master data, transactions and petty cash, and the stored procedures that the service calls.
 -- Parameters carry the names the service sends; inside a procedure, columns are always written
 -- with their table's alias, since a bare name means the parameter.
+CREATE DATABASE IF NOT EXISTS ece;
 USE ece;
 
 CREATE TABLE IF NOT EXISTS company (

@@ -1,7 +1,6 @@
 -- The accounts database: the companies, the devices registered to each, their terminals, and the
 -- database that holds each company's data. The service reads it through spwUserAccounts.
 CREATE DATABASE IF NOT EXISTS useraccounts;
-CREATE DATABASE IF NOT EXISTS ece;
 CREATE USER IF NOT EXISTS 'easmobile'@'localhost' IDENTIFIED BY 'easmobile';
 GRANT ALL ON useraccounts.* TO 'easmobile'@'localhost';
 GRANT ALL ON ece.* TO 'easmobile'@'localhost';
