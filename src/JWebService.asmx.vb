@@ -123,7 +123,8 @@ Public Class easmobileWS
 
         For Each item As String In items
             Dim rowstring As String = item.Replace("{", "").Replace("}", "")
-            Dim keyvalues As String() = rowstring.Split(New [Char]() {","c}, StringSplitOptions.RemoveEmptyEntries)
+            ' Splits at the commas outside the quoted keys and values, so a value may hold a comma.
+            Dim keyvalues As String() = Regex.Split(rowstring, ",(?=(?:[^""]*""[^""]*"")*[^""]*$)").Where(Function(pair) pair <> "").ToArray()
 
             For Each keyvalue As String In keyvalues
                 Try
@@ -143,7 +144,7 @@ Public Class easmobileWS
 
         For Each item As [String] In items
             Dim rowstring As String = item.Replace("{", "").Replace("}", "")
-            Dim keyvalues As String() = rowstring.Split(New [Char]() {","c}, StringSplitOptions.RemoveEmptyEntries)
+            Dim keyvalues As String() = Regex.Split(rowstring, ",(?=(?:[^""]*""[^""]*"")*[^""]*$)").Where(Function(pair) pair <> "").ToArray()
             Dim r As System.Data.DataRow = dt.NewRow()
 
             For Each keyvalue As [String] In keyvalues

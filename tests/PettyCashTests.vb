@@ -24,6 +24,12 @@ Public Class PettyCashTests
     End Sub
 
     <Fact>
+    Public Sub TransactKeepsACommaInsideAValue()
+        Dim answer As JsonElement = JsonDocument.Parse(Transact("PC1 pc123", "[" & Expense("PC1", "10", "7", "Fare, 10:30 trip") & "]")).RootElement
+        Assert.Contains(answer.GetProperty("cashdisbursement_pc").EnumerateArray(), Function(r) r.GetProperty("comment").GetString() = "Fare, 10:30 trip")
+    End Sub
+
+    <Fact>
     Public Sub TransactOfAMainAccountAnswersTheBranchsCashOnHand()
         Dim answer As JsonElement = JsonDocument.Parse(Transact("PC2 pc123", "[" & Expense("PC2", "20", "15", "Ink") & "]")).RootElement
         Dim spent As Decimal = CDec(Scalar("SELECT SUM(amount) FROM ece.cashdisbursement_pc WHERE branchid = 1"))
