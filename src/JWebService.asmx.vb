@@ -26,6 +26,7 @@ Public Class easmobileWS
         End Using
 
         constringmap = "MyConnectionStringECE"
+        globalDB = dbname
         employeeid = loginuserpass.Split(" ")(0)
         password = clsJCypher.StringCipher.Encrypt(loginuserpass.Split(" ")(1), "")
 
@@ -82,6 +83,7 @@ Public Class easmobileWS
         End Using
 
         constringmap = "MyConnectionStringECE"
+        globalDB = dbname
         password = clsJCypher.StringCipher.Encrypt(uap, "")
         returnstring = ""
         Try
@@ -238,7 +240,7 @@ Public Class easmobileWS
                 terminalid = rdr04("terminal")
             End While
         End Using
-        globalDB = dbname
+        globalDB = _del
         udt = clsJCypher.StringCipher.Encrypt(userpass, "")
         excla.terminalid = terminalid
         excla.hardware1 = hardware1
@@ -273,6 +275,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
+        globalDB = _del
         'get the products
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadProducts(branchid)
             While rdr.Read()
@@ -298,6 +301,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
+        globalDB = _del
         'download inventory
         Using rdr1 As SqlClient.SqlDataReader = clsAndroidWebService.DownloadInventory(branchid, warehouseid)
             While rdr1.Read()
@@ -326,7 +330,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
 
         'get customers
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadCustomers(dateupdated, CLng(empid))
@@ -353,7 +357,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         'get cash disbursement
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadCashDisbursement(warehouseid, branchid)
             While rdr.Read()
@@ -387,7 +391,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactions(branchid, warehouseid, dateupdated, empid)
@@ -417,7 +421,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactionsPertype(branchid, warehouseid, dateupdated, empid, transtype)
@@ -448,7 +452,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadInvoices(branchid, warehouseid, dateupdated, empid)
@@ -480,7 +484,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         value = New List(Of Object)()
 
         'download payment
@@ -528,7 +532,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
 
         'download employees
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadEmployees(branchid, warehouseid)
@@ -725,7 +729,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         'download products and inventory
         Dim i As New clsAndroidWebService()
         i.dumINV(warehouseid)
@@ -772,7 +776,7 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         value = New List(Of Object)()
 
-        globalDB = dbname
+        globalDB = _del
         Context.Response.ContentType = "application/json; charset=utf-8"
         Try
             For i As Integer = 0 To myDeserializedObjList.Count - 1
@@ -865,7 +869,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -926,7 +930,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
         Dim value As List(Of Object)
@@ -962,6 +966,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
+        globalDB = _del
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -1022,6 +1027,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
+        globalDB = _del
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -1075,7 +1081,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
         Dim inv As New clsAndroidWebService()
         inv.dumINV(warehouseid)
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.GetInventory(branchid, warehouseid, search)
@@ -1104,7 +1110,7 @@ Public Class easmobileWS
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = dbname
+        globalDB = _del
 
         'get on-hold checks
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadOnHoldChecks()

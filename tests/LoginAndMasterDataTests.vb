@@ -1,8 +1,8 @@
 ' Login, products, inventory and customers, for the seeded device DEV1 of company TESTCO.
 Public Class LoginAndMasterDataTests
-    Public Shared Function Login(userpass As String) As JsonElement
+    Public Shared Function Login(userpass As String, Optional dbname As String = "ece") As JsonElement
         Return PostJson("JAuthentication", "companycode", "TESTCO", "hardware", "DEV1", "username", "juan", "userpass", userpass,
-                        "dbname", "ece", "terminalid", "", "hardware1", "DEV1", "hardware2", "DEV1-B").GetProperty("ValReturn")
+                        "dbname", dbname, "terminalid", "", "hardware1", "DEV1", "hardware2", "DEV1-B").GetProperty("ValReturn")
     End Function
 
     Public Shared Function Customer(customerid As String, birthdate As String) As String
@@ -21,6 +21,11 @@ Public Class LoginAndMasterDataTests
         Assert.Equal("Main Branch", user.GetProperty("branchname").GetString())
         Assert.Equal(5, user.GetProperty("DocnoSO").GetInt32())
         Assert.Equal("juan" & vbTab & "1", Scalar("SELECT username, isonline FROM ece.terminal WHERE terminalid = 1"))
+    End Sub
+
+    <Fact>
+    Public Sub JAuthenticationReadsTheDevicesOwnDatabaseWhateverDbnameItSends()
+        Assert.Equal(100, Login("secret1", "ece_old")(0).GetProperty("employeeid").GetInt32())
     End Sub
 
     <Fact>
