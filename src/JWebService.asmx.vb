@@ -87,6 +87,7 @@ Public Class easmobileWS
         password = clsJCypher.StringCipher.Encrypt(uap, "")
         returnstring = ""
         Try
+            If dbname = "" Then Throw New UnauthorizedAccessException("The device is not registered to the company.")
             transaction.updatebpauap(tid, bpa, uaid, password)
             returnstring = """YES"""
         Catch ex As Exception

@@ -50,6 +50,13 @@ Public Class PettyCashTests
     End Sub
 
     <Fact>
+    Public Sub UpdatebpauapFromAnUnregisteredDeviceAnswersNoAndChangesNothing()
+        Assert.Equal("NO", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "NODEVICE", "tid", "1", "bpa", "BPA-X", "uaid", "UA-X",
+                                    "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+        Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ece.terminal WHERE bpa = 'BPA-X'"))
+    End Sub
+
+    <Fact>
     Public Sub UpdatebpauapOfAnUnknownTerminalAnswersNo()
         Assert.Equal("NO", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "DEV1", "tid", "999", "bpa", "BPA1", "uaid", "UA1",
                                     "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
