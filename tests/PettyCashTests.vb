@@ -6,6 +6,12 @@ Public Class PettyCashTests
                     "branchid", "", "warehouseid", "")
     End Function
 
+    ' Posts updatebpauap from the device hardware for terminal tid and answers its ISUPDATED.
+    Private Shared Function Updatebpauap(hardware As String, tid As String, bpa As String, uaid As String) As String
+        Return PostJson("updatebpauap", "companycode", "TESTCO", "hardware", hardware, "tid", tid, "bpa", bpa, "uaid", uaid,
+                        "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString()
+    End Function
+
     Private Shared Function Expense(employeeid As String, warehouseid As String, amount As String, comment As String) As String
         Return "{""cdid"":""0"",""branchid"":""1"",""warehouseid"":""" & warehouseid & """,""employeeid"":""" & employeeid &
             """,""cddate"":""2026-12-13"",""vendorid"":""1"",""expenseid"":""1"",""amount"":""" & amount & """,""comment"":""" & comment & """}"
@@ -44,21 +50,18 @@ Public Class PettyCashTests
 
     <Fact>
     Public Sub UpdatebpauapUpdatesTheTerminalsAccount()
-        Assert.Equal("YES", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "DEV1", "tid", "1", "bpa", "BPA1", "uaid", "UA1",
-                                     "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+        Assert.Equal("YES", Updatebpauap("DEV1", "1", "BPA1", "UA1"))
         Assert.Equal("BPA1" & vbTab & "UA1" & vbTab & "8OE7QF6Ncn+IXX9CvuZMGw==", Scalar("SELECT bpa, uaid, uap FROM ece.terminal WHERE terminalid = 1"))
     End Sub
 
     <Fact>
     Public Sub UpdatebpauapFromAnUnregisteredDeviceAnswersNoAndChangesNothing()
-        Assert.Equal("NO", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "NODEVICE", "tid", "1", "bpa", "BPA-X", "uaid", "UA-X",
-                                    "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+        Assert.Equal("NO", Updatebpauap("NODEVICE", "1", "BPA-X", "UA-X"))
         Assert.Equal("0", Scalar("SELECT COUNT(*) FROM ece.terminal WHERE bpa = 'BPA-X'"))
     End Sub
 
     <Fact>
     Public Sub UpdatebpauapOfAnUnknownTerminalAnswersNo()
-        Assert.Equal("NO", PostJson("updatebpauap", "companycode", "TESTCO", "hardware", "DEV1", "tid", "999", "bpa", "BPA1", "uaid", "UA1",
-                                    "uap", "newuap").GetProperty("response")(0).GetProperty("ISUPDATED").GetString())
+        Assert.Equal("NO", Updatebpauap("DEV1", "999", "BPA1", "UA1"))
     End Sub
 End Class
