@@ -172,10 +172,8 @@ Public Class easmobileWS
     Public Function JVerification(ByVal companycode As String, ByVal hardware As String) As String
         Dim value As New List(Of Object)()
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
-        Dim _del As String = ""
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.bverifiCation(companycode, hardware)
             While rdr.Read()
-                _del = rdr("databasename")
                 value.Add(New With {.value = rdr("value"), .companycode = rdr("companyid"), .hardwareid1 = rdr("hardwareid1"), .databasename = rdr("databasename"), .terminalid = rdr("terminalid"), .bcompanyid = rdr("bcompanyid"), .bterminalid = rdr("bterminalid")})
             End While
         End Using
@@ -191,10 +189,10 @@ Public Class easmobileWS
         Dim value As List(Of Object)
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
         Dim serializer As JavaScriptSerializer
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware1)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
@@ -229,10 +227,10 @@ Public Class easmobileWS
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
         Dim udt As String
         Dim excla As New clsAndroidWebService()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
@@ -241,7 +239,7 @@ Public Class easmobileWS
                 terminalid = rdr04("terminal")
             End While
         End Using
-        globalDB = _del
+        globalDB = databasename
         udt = clsJCypher.StringCipher.Encrypt(userpass, "")
         excla.terminalid = terminalid
         excla.hardware1 = hardware1
@@ -268,15 +266,15 @@ Public Class easmobileWS
         Dim value As New List(Of Object)()
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         serializer.MaxJsonLength = Int32.MaxValue
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'get the products
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadProducts(branchid)
             While rdr.Read()
@@ -294,15 +292,15 @@ Public Class easmobileWS
         Dim value As New List(Of Object)()
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         serializer.MaxJsonLength = Int32.MaxValue
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'download inventory
         Using rdr1 As SqlClient.SqlDataReader = clsAndroidWebService.DownloadInventory(branchid, warehouseid)
             While rdr1.Read()
@@ -324,14 +322,14 @@ Public Class easmobileWS
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
 
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
 
         'get customers
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadCustomers(dateupdated, CLng(empid))
@@ -351,14 +349,14 @@ Public Class easmobileWS
         Dim value2 As List(Of Object), dictionaryData As Dictionary(Of String, List(Of Object))
         Dim value As New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'get cash disbursement
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadCashDisbursement(warehouseid, branchid)
             While rdr.Read()
@@ -385,14 +383,14 @@ Public Class easmobileWS
         Dim value As List(Of Object)
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactions(branchid, warehouseid, dateupdated, empid)
@@ -415,14 +413,14 @@ Public Class easmobileWS
         Dim value As List(Of Object)
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactionsPertype(branchid, warehouseid, dateupdated, empid, transtype)
@@ -446,14 +444,14 @@ Public Class easmobileWS
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim excl As New clsAndroidWebService()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'download transaction
         value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadInvoices(branchid, warehouseid, dateupdated, empid)
@@ -478,14 +476,14 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim value1, value2, value3 As List(Of Object)
         Dim excla As New clsAndroidWebService()
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         value = New List(Of Object)()
 
         'download payment
@@ -526,14 +524,14 @@ Public Class easmobileWS
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
 
         'download employees
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadEmployees(branchid, warehouseid)
@@ -723,14 +721,14 @@ Public Class easmobileWS
         Dim value1 As List(Of Object)
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         'download products and inventory
         Dim i As New clsAndroidWebService()
         i.dumINV(warehouseid)
@@ -763,10 +761,10 @@ Public Class easmobileWS
         Dim excl As New clsAndroidWebService()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
@@ -777,7 +775,7 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         value = New List(Of Object)()
 
-        globalDB = _del
+        globalDB = databasename
         Context.Response.ContentType = "application/json; charset=utf-8"
         Try
             For i As Integer = 0 To myDeserializedObjList.Count - 1
@@ -863,14 +861,14 @@ Public Class easmobileWS
         Dim excl As New clsAndroidWebService()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -924,14 +922,14 @@ Public Class easmobileWS
         Dim excl As New clsAndroidWebService()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
         Dim value As List(Of Object)
@@ -960,14 +958,14 @@ Public Class easmobileWS
         Dim excl As New clsAndroidWebService()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -1021,14 +1019,14 @@ Public Class easmobileWS
         Dim excl As New clsAndroidWebService()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         Dim appendText As String
 
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
@@ -1075,14 +1073,14 @@ Public Class easmobileWS
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
         Dim inv As New clsAndroidWebService()
         inv.dumINV(warehouseid)
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.GetInventory(branchid, warehouseid, search)
@@ -1104,14 +1102,14 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
-        Dim _del As String = ""
+        Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
             While rdr0.Read()
-                _del = rdr0("databasename")
+                databasename = rdr0("databasename")
             End While
         End Using
         constringmap = "MyConnectionStringECE"
-        globalDB = _del
+        globalDB = databasename
 
         'get on-hold checks
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadOnHoldChecks()
