@@ -19,7 +19,7 @@ Public Class easmobileWS
         Dim dt1, dt2, dt3, dt4, dt5, dt6, ds1 As DataTable
         Dim returnstring As String
 
-        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             Do While rdr.Read
                 dbname = rdr.Item("databasename")
             Loop
@@ -76,7 +76,7 @@ Public Class easmobileWS
         Dim dbname As String = ""
         Dim password As String
         Dim returnstring As String
-        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             Do While rdr.Read
                 dbname = rdr.Item("databasename")
             Loop
@@ -172,7 +172,7 @@ Public Class easmobileWS
     Public Function JVerification(ByVal companycode As String, ByVal hardware As String) As String
         Dim value As New List(Of Object)()
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
-        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.bverifiCation(companycode, hardware)
+        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.bverification(companycode, hardware)
             While rdr.Read()
                 value.Add(New With {.value = rdr("value"), .companycode = rdr("companyid"), .hardwareid1 = rdr("hardwareid1"), .databasename = rdr("databasename"), .terminalid = rdr("terminalid"), .bcompanyid = rdr("bcompanyid"), .bterminalid = rdr("bterminalid")})
             End While
@@ -190,7 +190,7 @@ Public Class easmobileWS
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
         Dim serializer As JavaScriptSerializer
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware1)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware1)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -228,7 +228,7 @@ Public Class easmobileWS
         Dim udt As String
         Dim excla As New clsAndroidWebService()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -268,7 +268,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim databasename As String = ""
         serializer.MaxJsonLength = Int32.MaxValue
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -294,7 +294,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim databasename As String = ""
         serializer.MaxJsonLength = Int32.MaxValue
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -323,7 +323,7 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
 
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -350,7 +350,7 @@ Public Class easmobileWS
         Dim value As New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -384,7 +384,7 @@ Public Class easmobileWS
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -414,7 +414,7 @@ Public Class easmobileWS
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -445,7 +445,7 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         Dim excl As New clsAndroidWebService()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -477,7 +477,7 @@ Public Class easmobileWS
         Dim value1, value2, value3 As List(Of Object)
         Dim excla As New clsAndroidWebService()
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -525,7 +525,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -722,7 +722,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -762,7 +762,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -862,7 +862,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -923,7 +923,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -959,7 +959,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -1020,7 +1020,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         Dim myDeserializedObjList As List(Of jsTextArea) = serializer.Deserialize(Of List(Of jsTextArea))(alist)
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -1074,7 +1074,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While
@@ -1103,7 +1103,7 @@ Public Class easmobileWS
         Dim serializer As JavaScriptSerializer = New JavaScriptSerializer()
         serializer.MaxJsonLength = Int32.MaxValue
         Dim databasename As String = ""
-        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verifiCation(companycode, hardware)
+        Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
                 databasename = rdr0("databasename")
             End While

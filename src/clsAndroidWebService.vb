@@ -200,10 +200,10 @@ Public Class clsAndroidWebService
         Return result
     End Function
 
-    Public Shared Function verifiCation(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
+    Public Shared Function verification(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
         ' spwUserAccounts takes "suboperation" and "companyid", unlike the spmw procedures, which
         ' use "soperation" and "companycode". These names must match the procedure's own parameter
-        ' names. Suboperation 4 is this check, 8 is bverifiCation, 7 is getMobileTerminal and 5 is
+        ' names. Suboperation 4 is this check, 8 is bverification, 7 is getMobileTerminal and 5 is
         ' UploadTerminal.
         Dim param() As String = {"operation", "suboperation", "companyid", "hardwareid1"}
         Dim paramValue() As String = {0, 4, companycode, hardeware}
@@ -212,7 +212,7 @@ Public Class clsAndroidWebService
         Return dr
     End Function
 
-    Public Shared Function bverifiCation(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
+    Public Shared Function bverification(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
         Dim param() As String = {"operation", "suboperation", "companyid", "hardwareid1"}
         Dim paramValue() As String = {0, 8, companycode, hardeware}
         Dim dr As SqlDataReader
@@ -221,7 +221,7 @@ Public Class clsAndroidWebService
     End Function
     Public Shared Function getMobileTerminal(ByVal hardeware As String, ByVal companycode As String) As SqlDataReader
         ' The hardware id comes first both in the signature and in the arrays, the reverse of
-        ' verifiCation. Because both arguments are String, swapped arguments from a caller still
+        ' verification. Because both arguments are String, swapped arguments from a caller still
         ' compile.
         Dim param() As String = {"operation", "suboperation", "hardwareid1", "companyid"}
         Dim paramValue() As String = {0, 7, hardeware, companycode}
