@@ -200,39 +200,39 @@ Public Class clsAndroidWebService
         Return result
     End Function
 
-    Public Shared Function verification(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
+    Public Shared Function verification(ByVal companycode As String, ByVal hardware As String) As SqlDataReader
         ' spwUserAccounts takes "suboperation" and "companyid", unlike the spmw procedures, which
         ' use "soperation" and "companycode". These names must match the procedure's own parameter
         ' names. Suboperation 4 is this check, 8 is bverification, 7 is getMobileTerminal and 5 is
         ' UploadTerminal.
         Dim param() As String = {"operation", "suboperation", "companyid", "hardwareid1"}
-        Dim paramValue() As String = {0, 4, companycode, hardeware}
+        Dim paramValue() As String = {0, 4, companycode, hardware}
         Dim dr As SqlDataReader
         dr = GenericDA2.ManageQuery(param, paramValue, "spwUserAccounts", 0, 1)
         Return dr
     End Function
 
-    Public Shared Function bverification(ByVal companycode As String, ByVal hardeware As String) As SqlDataReader
+    Public Shared Function bverification(ByVal companycode As String, ByVal hardware As String) As SqlDataReader
         Dim param() As String = {"operation", "suboperation", "companyid", "hardwareid1"}
-        Dim paramValue() As String = {0, 8, companycode, hardeware}
+        Dim paramValue() As String = {0, 8, companycode, hardware}
         Dim dr As SqlDataReader
         dr = GenericDA2.ManageQuery(param, paramValue, "spwUserAccounts", 0, 1)
         Return dr
     End Function
-    Public Shared Function getMobileTerminal(ByVal hardeware As String, ByVal companycode As String) As SqlDataReader
+    Public Shared Function getMobileTerminal(ByVal hardware As String, ByVal companycode As String) As SqlDataReader
         ' The hardware id comes first both in the signature and in the arrays, the reverse of
         ' verification. Because both arguments are String, swapped arguments from a caller still
         ' compile.
         Dim param() As String = {"operation", "suboperation", "hardwareid1", "companyid"}
-        Dim paramValue() As String = {0, 7, hardeware, companycode}
+        Dim paramValue() As String = {0, 7, hardware, companycode}
         Dim dr As SqlDataReader
         dr = GenericDA2.ManageQuery(param, paramValue, "spwUserAccounts", 0, 1)
         Return dr
     End Function
 
-    Public Function UploadTerminal(ByVal companycode As String, ByVal hardeware1 As String, ByVal hardeware2 As String) As SqlDataReader
+    Public Function UploadTerminal(ByVal companycode As String, ByVal hardware1 As String, ByVal hardware2 As String) As SqlDataReader
         Dim param() As String = {"operation", "suboperation", "companyid", "hardwareid1", "hardwareid2"}
-        Dim paramValue() As String = {0, 5, companycode, hardeware1, hardeware2}
+        Dim paramValue() As String = {0, 5, companycode, hardware1, hardware2}
         Dim dr As SqlDataReader
         ' UploadTerminal passes 2, 0 to ManageQuery, like the upload methods, while the
         ' verification reads pass 0, 1.
@@ -721,10 +721,10 @@ Public Class clsAndroidWebService
         Return dr
     End Function
 
-    Public Function dumINV(ByVal warehousid As String) As SqlDataReader
+    Public Function dumINV(ByVal warehouseid As String) As SqlDataReader
         ' spInventoryDump takes no operation or soperation value, only the warehouse id as given.
         Dim param() As String = {"warehouseid"}
-        Dim paramValue() As String = {warehousid}
+        Dim paramValue() As String = {warehouseid}
         Dim dr As SqlDataReader
         dr = GenericDA.ManageQuery(param, paramValue, "spInventoryDump", 2, 0)
         Return dr
