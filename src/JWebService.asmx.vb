@@ -225,7 +225,7 @@ Public Class easmobileWS
     Public Function JAuthentication(ByVal companycode As String, ByVal hardware As String, ByVal username As String, ByVal userpass As String, ByVal dbname As String, ByVal terminalid As String, ByVal hardware1 As String, ByVal hardware2 As String) As String
         Dim value As New List(Of Object)()
         Dim dictionaryData As Dictionary(Of String, List(Of Object)) = New Dictionary(Of String, List(Of Object))()
-        Dim udt As String
+        Dim password As String
         Dim excla As New clsAndroidWebService()
         Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
@@ -240,14 +240,14 @@ Public Class easmobileWS
             End While
         End Using
         globalDB = databasename
-        udt = clsJCypher.StringCipher.Encrypt(userpass, "")
+        password = clsJCypher.StringCipher.Encrypt(userpass, "")
         excla.terminalid = terminalid
         excla.hardware1 = hardware1
         excla.hardware2 = hardware2
         excla.username = username
-        excla.password = udt
+        excla.password = password
         excla.UploadTerminalOnline()
-        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.exeAuthentication(companycode, username, udt, terminalid)
+        Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.exeAuthentication(companycode, username, password, terminalid)
             While rdr.Read()
                 value.Add(New With {.valreturn = rdr("valreturn"), .paymentid = rdr("paymentid"), .invoiceid = rdr("invoiceid"), .companyid = rdr("companyid"), .terminalid = rdr("terminalid"), .branchid = rdr("branchid"), .branchname = rdr("branchname"), .warehouseid = rdr("warehouseid"), .warehousedescription = rdr("warehousedescription"), .employeeid = rdr("employeeid"), .isadmin = rdr("isadmin"), .companyname = rdr("companyname"), .address = rdr("address"), .telnum = rdr("telnum"), .vatreg = rdr("vatreg"), .owner = rdr("owner"), .customerid = rdr("customerid"), .localbranchwarehouseid = rdr("localbranchwarehouseid"), .DocnoSO = rdr("DocnoSO"), .DocnoCR = rdr("DocnoCR"), .DocnoCN = rdr("DocnoCN"), .DocnoPayment = rdr("DocnoPayment"), .DocNoCheckReplacement = rdr("DocNoCheckReplacement")})
             End While
@@ -730,8 +730,8 @@ Public Class easmobileWS
         constringmap = "MyConnectionStringECE"
         globalDB = databasename
         'download products and inventory
-        Dim i As New clsAndroidWebService()
-        i.dumINV(warehouseid)
+        Dim inv As New clsAndroidWebService()
+        inv.dumINV(warehouseid)
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         value = New List(Of Object)()
         value1 = New List(Of Object)()
