@@ -50,7 +50,6 @@ Public Class easmobileWS
                 counttransact = counttransact + 1
             Next
             transaction.insert("cashdisbursement_pc", dt100)
-            returnstring = ""
             dt2 = transaction.retrieve("cashdisbursement_pc", employeeid, password, bid, ws)
             dt3 = transaction.retrieve("expenses_pc", employeeid, password, bid, ws)
             dt4 = transaction.retrieve("vendor_pc", employeeid, password, bid, ws)
@@ -133,7 +132,6 @@ Public Class easmobileWS
                 Try
                     Dim idx As Integer = keyvalue.IndexOf(":")
                     Dim key As String = keyvalue.Substring(0, idx - 1)
-                    Dim value As String = keyvalue.Substring(idx + 1)
                     If Not tmp.Contains(key.Replace("""", "")) Then tmp.Add(key.Replace("""", ""))
                 Catch ex As Exception
                     Throw New Exception(String.Format("Error Parsing Column Name : {0}", keyvalue))
@@ -188,7 +186,6 @@ Public Class easmobileWS
     Public Function JVerificationTerminal(ByVal companycode As String, ByVal hardware1 As String, ByVal hardware2 As String) As String
         Dim value As List(Of Object)
         Dim dictionaryData As Dictionary(Of String, List(Of Object))
-        Dim serializer As JavaScriptSerializer
         Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware1)
             While rdr0.Read()
@@ -198,7 +195,6 @@ Public Class easmobileWS
         constringmap = "MyConnectionStringECE"
 
         Dim excla As New clsAndroidWebService()
-        serializer = New JavaScriptSerializer()
 
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         value = New List(Of Object)()
@@ -392,7 +388,6 @@ Public Class easmobileWS
         constringmap = "MyConnectionStringECE"
         globalDB = databasename
         'download transaction
-        value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactions(branchid, warehouseid, dateupdated, empid)
             While rdr.Read()
                 value.Add(New With {.invoicebranchid = rdr("invoicebranchid"), .customershiptoid = rdr("customershiptoid"), .custrefno = rdr("custrefno"), .invoiceid = rdr("invoiceid"), .invoicedate = rdr("invoicedate").ToString(), .branchid = rdr("branchid"), .warehouseid = rdr("warehouseid"), .terminalid = rdr("terminalid"), .customerid = rdr("customerid"), .docno = rdr("docno"), .dateposted = rdr("dateposted").ToString(), .docdate = rdr("docdate").ToString(), .datedue = rdr("datedue").ToString(), .transtype = rdr("transtype"), .status = rdr("status"), .forapproval = (CInt(rdr("forapproval")) * -1).ToString(), .syncstatus = rdr("syncstatus"), .cmtypeid = rdr("cmtypeid"), .memo = rdr("memo"), .areaid = rdr("areaid"), .pricereferenceid = rdr("pricereferenceid"), .paymentmodeid = rdr("paymentmodeid"), .shippingtypeid = rdr("shippingtypeid"), .ispurchaseorder = (CInt(rdr("ispurchaseorder")) * -1).ToString, .partialdelivery = (CInt(rdr("partialdelivery")) * -1).ToString, .invoiceamount = rdr("invoiceamount"), .freightcharge = rdr("freightcharge"), .subtotaldiscountamt = rdr("subtotaldiscountamt"), .itemcode = rdr("itemcode"), .lotno = rdr("lotno"), .expiry = rdr("expiry").ToString(), .qty = rdr("qty"), .unitcost = rdr("unitcost"), .price = rdr("price"), .discounttypeid = rdr("discounttypeid"), .discountpercent = rdr("discountpercent"), .itemtaxid = rdr("itemtaxid"), .taxpercent = rdr("taxpercent"), .isvoid = (CInt(rdr("isvoid")) * -1).ToString, .trauthorizationid = rdr("trauthorizationid"), .authorizationid = rdr("authorizationid"), .dateauthorized = rdr("dateauthorized").ToString(), .subtotaldisc = rdr("subtotaldisc"), .sc_pwddiscountpercent = rdr("sc_pwddiscountpercent"), .sc_pwd = rdr("sc_pwd"), .isadjusted = (CInt(rdr("isadjusted")) * -1).ToString, .detailstatus = rdr("detailstatus"), .refinvoicedetailsid = rdr("refinvoicedetailsid"), .servedquantity = rdr("servedquantity"), .salesrepid = rdr("salesrepid"), .collectorid = rdr("collectorid"), .cashierid = rdr("cashierid"), .datecreated = rdr("datecreated").ToString(), .updatedbyid = rdr("updatedbyid"), .dateupdated = rdr("dateupdated").ToString()})
@@ -422,7 +417,6 @@ Public Class easmobileWS
         constringmap = "MyConnectionStringECE"
         globalDB = databasename
         'download transaction
-        value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadTransactionsPertype(branchid, warehouseid, dateupdated, empid, transtype)
             While rdr.Read()
                 value.Add(New With {.invoicebranchid = rdr("invoicebranchid"), .customershiptoid = rdr("customershiptoid"), .custrefno = rdr("custrefno"), .invoiceid = rdr("invoiceid"), .invoicedate = rdr("invoicedate").ToString(), .branchid = rdr("branchid"), .warehouseid = rdr("warehouseid"), .terminalid = rdr("terminalid"), .customerid = rdr("customerid"), .docno = rdr("docno"), .dateposted = rdr("dateposted").ToString(), .docdate = rdr("docdate").ToString(), .datedue = rdr("datedue").ToString(), .transtype = rdr("transtype"), .status = rdr("status"), .forapproval = (CInt(rdr("forapproval")) * -1).ToString(), .syncstatus = rdr("syncstatus"), .cmtypeid = rdr("cmtypeid"), .memo = rdr("memo"), .areaid = rdr("areaid"), .pricereferenceid = rdr("pricereferenceid"), .paymentmodeid = rdr("paymentmodeid"), .shippingtypeid = rdr("shippingtypeid"), .ispurchaseorder = (CInt(rdr("ispurchaseorder")) * -1).ToString, .partialdelivery = (CInt(rdr("partialdelivery")) * -1).ToString, .invoiceamount = rdr("invoiceamount"), .freightcharge = rdr("freightcharge"), .subtotaldiscountamt = rdr("subtotaldiscountamt"), .itemcode = rdr("itemcode"), .lotno = rdr("lotno"), .expiry = rdr("expiry").ToString(), .qty = rdr("qty"), .unitcost = rdr("unitcost"), .price = rdr("price"), .discounttypeid = rdr("discounttypeid"), .discountpercent = rdr("discountpercent"), .itemtaxid = rdr("itemtaxid"), .taxpercent = rdr("taxpercent"), .isvoid = (CInt(rdr("isvoid")) * -1).ToString, .trauthorizationid = rdr("trauthorizationid"), .authorizationid = rdr("authorizationid"), .dateauthorized = rdr("dateauthorized").ToString(), .subtotaldisc = rdr("subtotaldisc"), .sc_pwddiscountpercent = rdr("sc_pwddiscountpercent"), .sc_pwd = rdr("sc_pwd"), .isadjusted = (CInt(rdr("isadjusted")) * -1).ToString, .detailstatus = rdr("detailstatus"), .refinvoicedetailsid = rdr("refinvoicedetailsid"), .servedquantity = rdr("servedquantity"), .salesrepid = rdr("salesrepid"), .collectorid = rdr("collectorid"), .cashierid = rdr("cashierid"), .datecreated = rdr("datecreated").ToString(), .updatedbyid = rdr("updatedbyid"), .dateupdated = rdr("dateupdated").ToString()})
@@ -453,7 +447,6 @@ Public Class easmobileWS
         constringmap = "MyConnectionStringECE"
         globalDB = databasename
         'download transaction
-        value = New List(Of Object)()
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadInvoices(branchid, warehouseid, dateupdated, empid)
             While rdr.Read()
                 value.Add(New With {.invoicebranchid = rdr("invoicebranchid"), .customershiptoid = rdr("customershiptoid"), .custrefno = rdr("custrefno"), .invoiceid = rdr("invoiceid"), .invoicedate = rdr("invoicedate").ToString(), .branchid = rdr("branchid"), .warehouseid = rdr("warehouseid"), .terminalid = rdr("terminalid"), .customerid = rdr("customerid"), .docno = rdr("docno"), .dateposted = rdr("dateposted").ToString(), .docdate = rdr("docdate").ToString(), .datedue = rdr("datedue").ToString(), .transtype = rdr("transtype"), .status = rdr("status"), .forapproval = (CInt(rdr("forapproval")) * -1).ToString(), .cmtypeid = rdr("cmtypeid"), .memo = rdr("memo"), .areaid = rdr("areaid"), .pricereferenceid = rdr("pricereferenceid"), .paymentmodeid = rdr("paymentmodeid"), .shippingtypeid = rdr("shippingtypeid"), .ispurchaseorder = (CInt(rdr("ispurchaseorder")) * -1).ToString, .partialdelivery = (CInt(rdr("partialdelivery")) * -1).ToString, .invoiceamount = rdr("invoiceamount"), .freightcharge = rdr("freightcharge"), .subtotaldiscountamt = rdr("subtotaldiscountamt"), .itemcode = rdr("itemcode"), .lotno = rdr("lotno"), .expiry = rdr("expiry").ToString(), .qty = rdr("qty"), .unitcost = rdr("unitcost"), .price = rdr("price"), .discounttypeid = rdr("discounttypeid"), .discountpercent = rdr("discountpercent"), .itemtaxid = rdr("itemtaxid"), .taxpercent = rdr("taxpercent"), .isvoid = (CInt(rdr("isvoid")) * -1).ToString, .trauthorizationid = rdr("trauthorizationid"), .authorizationid = rdr("authorizationid"), .dateauthorized = rdr("dateauthorized").ToString(), .subtotaldisc = rdr("subtotaldisc"), .sc_pwddiscountpercent = rdr("sc_pwddiscountpercent"), .sc_pwd = rdr("sc_pwd"), .isadjusted = (CInt(rdr("isadjusted")) * -1).ToString(), .detailstatus = rdr("detailstatus"), .refinvoicedetailsid = rdr("refinvoicedetailsid"), .servedquantity = rdr("servedquantity"), .salesrepid = rdr("salesrepid"), .collectorid = rdr("collectorid"), .cashierid = rdr("cashierid"), .datecreated = rdr("datecreated").ToString(), .updatedbyid = rdr("updatedbyid"), .dateupdated = rdr("dateupdated").ToString()})
@@ -474,8 +467,7 @@ Public Class easmobileWS
         Dim value As List(Of Object)
         value = New List(Of Object)()
         dictionaryData = New Dictionary(Of String, List(Of Object))()
-        Dim value1, value2, value3 As List(Of Object)
-        Dim excla As New clsAndroidWebService()
+        Dim value1, value2 As List(Of Object)
         Dim databasename As String = ""
         Using rdr0 As SqlClient.SqlDataReader = clsAndroidWebService.verification(companycode, hardware)
             While rdr0.Read()
@@ -484,7 +476,6 @@ Public Class easmobileWS
         End Using
         constringmap = "MyConnectionStringECE"
         globalDB = databasename
-        value = New List(Of Object)()
 
         'download payment
         Using rdr As SqlClient.SqlDataReader = clsAndroidWebService.DownloadPayment(branchid, warehouseid, dateupdated, empid)
@@ -936,7 +927,6 @@ Public Class easmobileWS
         dictionaryData = New Dictionary(Of String, List(Of Object))()
         value = New List(Of Object)()
         Context.Response.ContentType = "application/json; charset=utf-8"
-        Dim appendText As String = ""
         Dim resultText As String
         Try
             For i As Integer = 0 To myDeserializedObjList.Count - 1
